@@ -6,6 +6,12 @@ cd "$(dirname "$0")"
 setup() { # installs what the site and its callers ($@) need, then builds it
     local packages="mono-fastcgi-server4 libmono-system-web-extensions4.0-cil libmono-sqlite4.0-cil nginx-light sqlite3 curl $*"
     dpkg -s $packages >/dev/null 2>&1 || { apt-get update && apt-get install -y $packages; }
+    npm ci --no-audit --no-fund
+    mkdir -p src/jqueryui/js src/PP/js
+    cp node_modules/jquery/jquery.js src/jqueryui/js/jquery-1.9.0.js
+    cp node_modules/jquery-ui-dist/jquery-ui.js src/PP/js/jquery-ui-1.10.0.custom.js
+    cp node_modules/jquery-ui-dist/jquery-ui.css src/PP/CSS/jquery-ui-1.10.0.custom.css
+    cp -r node_modules/jquery-ui-dist/images src/PP/CSS/
     dotnet build src/App.vbproj
 }
 

@@ -110,4 +110,15 @@ Public Class PaymentHistoryTests
         Assert.Equal({"T4"}, Cards())
     End Sub
 
+    <Fact>
+    Public Sub ViewDetailsShowsTheCardsPayment()
+        SignIn("U1")
+        Driver.FindElements(By.CssSelector(".btnPay"))(1).Click()
+        Assert.Contains("Bank Transaction Id TXN2", Driver.FindElement(By.CssSelector(".ui-dialog")).Text)
+        Driver.FindElement(By.CssSelector(".ui-dialog-titlebar-close")).Click()
+        Choose("cmbStatus", "Success")
+        Driver.FindElements(By.CssSelector(".btnPay"))(1).Click()
+        Assert.Contains("Bank Transaction Id TXN3", Driver.FindElement(By.CssSelector(".ui-dialog")).Text)
+    End Sub
+
 End Class

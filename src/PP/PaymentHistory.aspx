@@ -181,7 +181,17 @@
                 <script type="text/javascript">
                     
                     $(document).ready(function () {
-                       
+                        // Bound on the document, so that it serves the cards that a filter's async postback puts in place too.
+                        $(document).on('click', '.btnPay', function () {
+                            var card = $(this).closest('.ViewCard');
+                            var details = $('<table></table>');
+                            $.each([['Transaction Id', 'prckey'], ['Type', 'reqtype'], ['Transaction Date', 'prddate'], ['Patient ID', 'ptno'], ['Patient Name', 'ptname'], ['IP No', 'ipno'],
+                                    ['Amount', 'amount'], ['Status', 'status'], ['Bank Transaction Id', 'banktransid'], ['Bank Receipt No', 'bankreceipt']], function (i, field) {
+                                var value = card.attr('data-' + field[1]);
+                                details.append($('<tr></tr>').append($('<th align="left"></th>').text(field[0]), $('<td></td>').text(field[1] == 'status' ? (value == 'S' ? 'Success' : 'Failed') : value)));
+                            });
+                            details.dialog({ title: 'Payment Details', modal: true, width: 400, close: function () { $(this).remove(); } });
+                        });
                     });
 
                 </script>
