@@ -102,12 +102,20 @@ Public Class PaymentHistoryTests
     End Sub
 
     <Fact>
-    Public Sub HospitalFilterListsActiveHospitals()
+    Public Sub HospitalFilterListsActiveHospitalsAndHidesWhenOnlyOne()
         SignIn("U1")
         Assert.Equal({"City Hospital", "Lake Hospital"}, Options("cmbHospital"))
         Assert.Equal("City Hospital", New SelectElement(Driver.FindElement(By.Id("cmbHospital"))).SelectedOption.Text)
         Choose("cmbHospital", "Lake Hospital")
         Assert.Equal({"T4"}, Cards())
+        Dim sqlite As Action(Of String) = Sub(sql) Diagnostics.Process.Start("sqlite3", {Environment.GetEnvironmentVariable("SITE_DB"), sql}).WaitForExit()
+        sqlite("UPDATE MultiHospital SET Active = 'N' WHERE MH_Code = 'H2'")
+        Try
+            Driver.Navigate().GoToUrl(Page)
+            Assert.False(Driver.FindElement(By.Id("divHospital")).Displayed)
+        Finally
+            sqlite("UPDATE MultiHospital SET Active = 'Y' WHERE MH_Code = 'H2'")
+        End Try
     End Sub
 
     <Fact>
