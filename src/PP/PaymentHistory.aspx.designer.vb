@@ -180,7 +180,7 @@ Partial Public Class PP_PaymentHistory
     '''</summary>
     Protected ReadOnly Property Profile() As Global.System.Web.Profile.DefaultProfile
         Get
-            Return CType(CType(Me.Context.Profile,Global.System.Web.Profile.DefaultProfile),Global.System.Web.Profile.DefaultProfile)
+            Return CType(Me.Context.Profile,Global.System.Web.Profile.DefaultProfile)
         End Get
     End Property
 
@@ -189,7 +189,7 @@ Partial Public Class PP_PaymentHistory
     '''</summary>
     Protected ReadOnly Property ApplicationInstance() As Global.ASP.global_asax
         Get
-            Return CType(CType(Me.Context.ApplicationInstance,Global.ASP.global_asax),Global.ASP.global_asax)
+            Return CType(Me.Context.ApplicationInstance,Global.ASP.global_asax)
         End Get
     End Property
 End Class
