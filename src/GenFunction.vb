@@ -4,7 +4,7 @@ Imports System.Web.Security
 Public Class GenFunction
 
     ' Sends a request without a portal session to the sign-in page, which comes back to it after.
-    Public Sub CheckPotalSession()
+    Public Sub CheckPortalSession()
         Dim ctx As HttpContext = HttpContext.Current
         If String.IsNullOrEmpty(ctx.Session("PortalUserCode")) Then
             ctx.Response.Redirect(FormsAuthentication.LoginUrl & "?ReturnUrl=" & HttpUtility.UrlEncode(ctx.Request.RawUrl), True)

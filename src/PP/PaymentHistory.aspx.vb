@@ -13,7 +13,7 @@ Partial Class PP_PaymentHistory
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' The session check runs before any data is loaded.
-        _genFun.CheckPotalSession()
+        _genFun.CheckPortalSession()
         If Not IsPostBack Then
             ' Both lists must be filled before FillRepeater, which reads their selections.
             FillHospital()
