@@ -29,7 +29,7 @@ Partial Class PP_PaymentHistory
         ' This runs on every request, postbacks included, after the first-load binding. The flag
         ' is only ever set to "Y" here and never cleared.
         _Criteria.Clear()
-        Dim _ho As Cylaza.Mediware.CAS.Core.HospitalDto = (New Cylaza.Mediware.CAS.Domain.HospitalBLL()).Retrieve(_Criteria).ElementAtOrDefault(0)
+        Dim _ho As HospitalDto = (New HospitalBLL()).Retrieve(_Criteria).ElementAtOrDefault(0)
         If _ho.CentralHospital = True Then
             ViewState("_CentralHospital") = "Y"
         End If
@@ -131,7 +131,7 @@ Partial Class PP_PaymentHistory
                 Status = "All"
             End If
 
-            drBookedMain = (New Cylaza.Mediware.CAS.Domain.OnlinePaymentBLL()).GetPaymentHistory(Session("PortalUserCode"), PatientNo, HoCode, DateTime.Today.AddYears(-1), DateTime.Today, "", Status)
+            drBookedMain = (New OnlinePaymentBLL()).GetPaymentHistory(Session("PortalUserCode"), PatientNo, HoCode, DateTime.Today.AddYears(-1), DateTime.Today, "", Status)
 
             rptList.DataSource = drBookedMain
             rptList.DataBind()
