@@ -100,7 +100,7 @@ Partial Class PP_PaymentHistory
             Dim PatientNo As String = ""
             Dim HoCode As String = ""
             Dim Status As String = ""
-            Dim drBookedMain As DataTable
+            Dim dtPaymentHistory As DataTable
 
             If cmbPatient.SelectedIndex = 0 Then
                 PatientNo = ""
@@ -131,12 +131,12 @@ Partial Class PP_PaymentHistory
                 Status = "All"
             End If
 
-            drBookedMain = (New OnlinePaymentBLL()).GetPaymentHistory(Session("PortalUserCode"), PatientNo, HoCode, DateTime.Today.AddYears(-1), DateTime.Today, "", Status)
+            dtPaymentHistory = (New OnlinePaymentBLL()).GetPaymentHistory(Session("PortalUserCode"), PatientNo, HoCode, DateTime.Today.AddYears(-1), DateTime.Today, "", Status)
 
-            rptList.DataSource = drBookedMain
+            rptList.DataSource = dtPaymentHistory
             rptList.DataBind()
 
-            If drBookedMain.Rows.Count > 0 Then
+            If dtPaymentHistory.Rows.Count > 0 Then
                 divNoData.Visible = False
             Else
                 divNoData.InnerText = "No payment history !"
